@@ -274,6 +274,14 @@ Module SQLite
         ExecuteNonQuery(sql, DataBaseName)
     End Sub
 
+    ''' <summary>
+    ''' Creates the Users, Repeaters and Map tables in DataBaseName from the column lists above.
+    ''' </summary>
+    Public Sub CreateTables()
+        CreateTable("Users", UserColumns.Split(","c))
+        CreateTable("Repeaters", RepeaterColumns.Split(","c))
+        CreateTable("Map", MAPCOLUMNS.Split(","c))
+    End Sub
 
     ''' <summary>
     ''' Inserts one row per element of the "rptrs" array, one statement at a time. A failed insert

@@ -1,0 +1,26 @@
+''' <summary>
+''' Answers the modal windows (message boxes, dialogs) that an action opens: a timer ticks inside
+''' their loop and clicks the button whose Text is answer, or closes the window.
+''' </summary>
+Friend Module Boxes
+
+    Function Answering(ByVal answer As String, ByVal act As Action) As Integer
+        Dim answered As Integer = 0
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray()
+                                   answered += 1
+                                   Dim b As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = answer)
+                                   If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            act()
+        Finally
+            t.Stop()
+        End Try
+        Return answered
+    End Function
+
+End Module
