@@ -37,12 +37,11 @@ Public Class ModuleTests
     <Fact>
     Public Sub ErrorsShowABoxAndKeepWhatCameBefore()
         NewDatabase()
-        Dim boxes As Integer = Answering("OK", Sub() ParseRepaters(Json("r.json", "{'rptrs':[" & Repeater & ",{'locator':310002}," & Repeater.Replace("310001", "310003") & "]}")))
-        Assert.Equal(1, boxes)
+        Assert.Single(Answering("OK", Sub() ParseRepaters(Json("r.json", "{'rptrs':[" & Repeater & ",{'locator':310002}," & Repeater.Replace("310001", "310003") & "]}"))))
         Assert.Equal(1, Rows("Repeaters").Length)
 
         Dim dt As DataTable = Nothing
-        Assert.Equal(1, Answering("OK", Sub() dt = GetDataTable("select * from Missing", DataBaseName, "Missing")))
+        Assert.Single(Answering("OK", Sub() dt = GetDataTable("select * from Missing", DataBaseName, "Missing")))
         Assert.Equal(0, dt.Rows.Count)
     End Sub
 
@@ -55,7 +54,7 @@ Public Class ModuleTests
         grid.Rows.Add("K1A", "Smith, J", DBNull.Value)
         grid.Rows.Add(DBNull.Value, "x", "Boston")
 
-        Assert.Equal(1, Answering("OK", Sub() ExportDGVToCSV("out.csv", grid)))
+        Assert.Single(Answering("OK", Sub() ExportDGVToCSV("out.csv", grid)))
         Assert.Equal({"Callsign,Remarks,City", "K1A,Smith J,", ",x,Boston"}, IO.File.ReadAllLines("out.csv"))
     End Sub
 
