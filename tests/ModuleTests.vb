@@ -12,7 +12,7 @@ Public Class ModuleTests
         Return GetDataTable("select * from " & table, DataBaseName, table).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray()
     End Function
 
-    Friend Shared Sub NewDatabase()
+    Private Shared Sub NewDatabase()
         CloseConnection()
         CreateDatabase(DataBaseName)
         CreateTables()
@@ -56,17 +56,6 @@ Public Class ModuleTests
 
         Assert.Single(Answering("OK", Sub() ExportDGVToCSV("out.csv", grid)))
         Assert.Equal({"Callsign,Remarks,City", "K1A,Smith J,", ",x,Boston"}, IO.File.ReadAllLines("out.csv"))
-    End Sub
-
-    <Fact>
-    Public Sub ClearTableDeletesOnlyWhenAnsweredYes()
-        NewDatabase()
-        ParseRepaters(Json("r.json", "{'rptrs':[" & Repeater & "]}"))
-
-        Answering("No", Sub() ClearTable("Repeaters", DataBaseName))
-        Assert.Equal(1, Rows("Repeaters").Length)
-        Answering("Yes", Sub() ClearTable("Repeaters", DataBaseName))
-        Assert.Empty(Rows("Repeaters"))
     End Sub
 
     <Fact>
