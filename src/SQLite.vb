@@ -148,8 +148,8 @@ Module SQLite
     End Function
 
     ''' <summary>
-    ''' A NULL result comes back as an empty string. Exceptions are not caught here, unlike in the
-    ''' other helpers.
+    ''' A NULL result, or no row at all, comes back as an empty string. Exceptions are not caught
+    ''' here, unlike in the other helpers.
     ''' </summary>
     Public Function ExecuteScalar(ByVal sql As String, ByVal database As String) As String
         If Not isOpen Then
@@ -159,7 +159,7 @@ Module SQLite
         Dim mycommand As New SQLiteCommand(cnn)
         mycommand.CommandText = sql
         x = mycommand.ExecuteScalar
-        If Not IsDBNull(x) Then
+        If x IsNot Nothing AndAlso Not IsDBNull(x) Then
             Return x.ToString
         End If
         Return ""
@@ -236,6 +236,8 @@ Module SQLite
 
         ' go through each row in the datagrid
         For I_iRecordCnt = 0 To DataGridView.Rows.Count - 1
+            ' the new-row placeholder holds no record
+            If DataGridView.Rows(I_iRecordCnt).IsNewRow Then Continue For
             ' reset the string being built
             I_strString = ""
             ' add each column value into the string
@@ -409,8 +411,9 @@ Module SQLite
 
         Dim str As MatchCollection = link.Matches(s)
 
-        For Each match As Match In str
-            s = s.Replace(match.Value, "<a href='" & match.Value & "' target=""_blank"">" & match.Value & "</a>")
+        ' Last match first, so each is wrapped once, in place, and the earlier indexes still hold.
+        For i As Integer = str.Count - 1 To 0 Step -1
+            s = s.Remove(str(i).Index, str(i).Length).Insert(str(i).Index, "<a href='" & str(i).Value & "' target=""_blank"">" & str(i).Value & "</a>")
         Next
 
         Return s

@@ -43,6 +43,8 @@ Public Class ModuleTests
         Dim dt As DataTable = Nothing
         Assert.Single(Answering("OK", Sub() dt = GetDataTable("select * from Missing", DataBaseName, "Missing")))
         Assert.Equal(0, dt.Rows.Count)
+
+        Assert.Equal("", ExecuteScalar("select Callsign from Repeaters where Locator = 0", DataBaseName))
     End Sub
 
     <Fact>
