@@ -14,7 +14,7 @@ Module SQLite
     Public Const URL_MAP As String = "https://www.radioid.net/static/map.json"
 
     ''' <summary>
-    ''' Same column order as the Insert statement in ParseRepaters.
+    ''' Same column order as the Insert statement in ParseRepeaters.
     ''' </summary>
     Private Const RepeaterColumns As String = "Locator,Callsign,City,State,Country,Frequency,Offset,Color_Code,Time_Slot,Trustee,Assigned,IPSC_Network,Map,Map_Info"
     Private Const UserColumns As String = "Radio_ID,Callsign,Surname,Name,City,State,Country,Remarks"
@@ -290,7 +290,7 @@ Module SQLite
     ''' shows a message and the loop goes on. A missing key makes SelectToken return Nothing, and
     ''' ToString then throws, which ends the import with the earlier rows already stored.
     ''' </summary>
-    Public Sub ParseRepaters(Filename As String)
+    Public Sub ParseRepeaters(Filename As String)
         Dim sql As String = ""
 
         Try
@@ -325,7 +325,7 @@ Module SQLite
     End Sub
 
     ''' <summary>
-    ''' Same scheme as ParseRepaters over the "users" array. fname fills Name.
+    ''' Same scheme as ParseRepeaters over the "users" array. fname fills Name.
     ''' </summary>
     Public Sub ParseUsers(Filename As String)
         Dim sql As String = ""

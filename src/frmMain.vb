@@ -35,7 +35,7 @@ Public Class frmMain
         CreateDatabase(DataBaseName)
         CreateTables()
         ParseUsers(DataFolder & "users.json")
-        ParseRepaters(DataFolder & "rptrs.json")
+        ParseRepeaters(DataFolder & "rptrs.json")
         ParseMap(DataFolder & "map.json")
         ShowTable(tbl)
     End Sub

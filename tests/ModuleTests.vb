@@ -26,7 +26,7 @@ Public Class ModuleTests
         Assert.Equal("Id|INTEGER|1", id("name") & "|" & id("type") & "|" & id("pk"))
 
         ParseUsers(Json("u.json", "{'users':[{'radio_id':3100001,'callsign':'K1A','surname':'SMITH','fname':'JOHN','city':'NEW YORK','state':'NY','country':'UNITED STATES','remarks':'r'}]}"))
-        ParseRepaters(Json("r.json", "{'rptrs':[" & Repeater & "]}"))
+        ParseRepeaters(Json("r.json", "{'rptrs':[" & Repeater & "]}"))
         ParseMap(Json("m.json", "{'markers':[" & Repeater & "]}"))
 
         Assert.Equal({"3100001|K1A|Smith|John|New York|NY|United States|r"}, Rows("Users"))
@@ -37,7 +37,7 @@ Public Class ModuleTests
     <Fact>
     Public Sub ErrorsShowABoxAndKeepWhatCameBefore()
         NewDatabase()
-        Assert.Single(Answering("OK", Sub() ParseRepaters(Json("r.json", "{'rptrs':[" & Repeater & ",{'locator':310002}," & Repeater.Replace("310001", "310003") & "]}"))))
+        Assert.Single(Answering("OK", Sub() ParseRepeaters(Json("r.json", "{'rptrs':[" & Repeater & ",{'locator':310002}," & Repeater.Replace("310001", "310003") & "]}"))))
         Assert.Equal(1, Rows("Repeaters").Length)
 
         Dim dt As DataTable = Nothing
