@@ -155,12 +155,12 @@ Module SQLite
         If Not isOpen Then
             OpenConnection(database)
         End If
-        Dim x As Object
+        Dim result As Object
         Dim mycommand As New SQLiteCommand(cnn)
         mycommand.CommandText = sql
-        x = mycommand.ExecuteScalar
-        If x IsNot Nothing AndAlso Not IsDBNull(x) Then
-            Return x.ToString
+        result = mycommand.ExecuteScalar
+        If result IsNot Nothing AndAlso Not IsDBNull(result) Then
+            Return result.ToString
         End If
         Return ""
     End Function
@@ -185,10 +185,10 @@ Module SQLite
             OpenConnection(database)
         End If
 
-        Dim x As New SQLiteCommand(cnn)
-        x.CommandText = sql
+        Dim mycommand As New SQLiteCommand(cnn)
+        mycommand.CommandText = sql
         Try
-            x.ExecuteNonQuery()
+            mycommand.ExecuteNonQuery()
             Return True
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Exception", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -409,11 +409,11 @@ Module SQLite
 
         Dim link As New Regex("http://([\w+?\.\w+])+([a-zA-Z0-9\~\!\@\#\$\%\^\&amp;\*\(\)_\-\=\+\\\/\?\.\:\;\'\,]*)?", RegexOptions.IgnoreCase)
 
-        Dim str As MatchCollection = link.Matches(s)
+        Dim matches As MatchCollection = link.Matches(s)
 
         ' Last match first, so each is wrapped once, in place, and the earlier indexes still hold.
-        For i As Integer = str.Count - 1 To 0 Step -1
-            s = s.Remove(str(i).Index, str(i).Length).Insert(str(i).Index, "<a href='" & str(i).Value & "' target=""_blank"">" & str(i).Value & "</a>")
+        For i As Integer = matches.Count - 1 To 0 Step -1
+            s = s.Remove(matches(i).Index, matches(i).Length).Insert(matches(i).Index, "<a href='" & matches(i).Value & "' target=""_blank"">" & matches(i).Value & "</a>")
         Next
 
         Return s
