@@ -76,8 +76,7 @@ Module SQLite
         If Not isOpen Then
             OpenConnection(database)
         End If
-        Dim dbAdapter1 As New SQLiteDataAdapter(sql, cnn)
-        Return dbAdapter1
+        Return New SQLiteDataAdapter(sql, cnn)
     End Function
 
     ''' <summary>
@@ -362,8 +361,7 @@ Module SQLite
         Dim sql As String = ""
 
         Try
-            Dim f As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(System.IO.File.ReadAllText(filename))
-            Dim objects As Newtonsoft.Json.Linq.JArray = f.GetValue("markers")
+            Dim objects As Newtonsoft.Json.Linq.JArray = Newtonsoft.Json.Linq.JObject.Parse(System.IO.File.ReadAllText(filename)).GetValue("markers")
 
             For Each Item As Newtonsoft.Json.Linq.JObject In objects
 
